@@ -202,7 +202,9 @@ Public Class NEWSGrpah
             Next
             Dim GraphTree As New Grasshopper.DataTree(Of Integer)
             For i As Integer = 0 To TempVerticeAndNeighs.Count - 1
-                Array.Sort(AllDist(i).ToArray, TempVerticeAndNeighs(i).ToArray)
+                Dim SortedNeighbours As Integer() = TempVerticeAndNeighs(i).ToArray
+                Array.Sort(AllDist(i).ToArray, SortedNeighbours)
+                TempVerticeAndNeighs(i) = SortedNeighbours.ToList
             Next
             For i As Integer = 0 To TempVerticeAndNeighs.Count - 1
                 ' EnsurePath creates a branch for every vertex, isolated ones included, so branch
