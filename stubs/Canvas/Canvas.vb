@@ -57,7 +57,7 @@ Public Module Canvas
         For Each pair As KeyValuePair(Of String, GH_Component) In placed
             pair.Value.ComputeData()
             For Each p As GH_Param In pair.Value.Params.Output
-                out.WriteLine($"{pair.Key}.{p.NickName} = {TreeText(p.VolatileData)}")
+                out.WriteLine($"{pair.Key}.{p.NickName} = {TreeText(p.VolatileData)}".TrimEnd)
             Next
             For Each level As GH_RuntimeMessageLevel In {GH_RuntimeMessageLevel.Error, GH_RuntimeMessageLevel.Warning, GH_RuntimeMessageLevel.Remark}
                 For Each message As String In pair.Value.RuntimeMessages(level)
