@@ -88,7 +88,11 @@ Public Module Canvas
                 path = New GH_Path(braces.Groups(1).Value.Split(";"c).Select(AddressOf Integer.Parse).ToArray)
                 tree.EnsurePath(path)
             Else
-                tree.Add(Value(typeName, token), path)
+                Try
+                    tree.Add(Value(typeName, token), path)
+                Catch ex As Exception
+                    Throw New FormatException($"cannot read {token} as {typeName}")
+                End Try
             End If
         Next
         Return tree
@@ -117,7 +121,7 @@ Public Module Canvas
                     End Select
                     If typeName = "Curve" And pts.Count > 1 Then Return New Polyline(pts).ToNurbsCurve
                 End If
-                Throw New FormatException($"cannot read {token} as {typeName}")
+                Throw New FormatException()
             Case Else : Return token
         End Select
     End Function
