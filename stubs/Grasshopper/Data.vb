@@ -95,7 +95,7 @@ Namespace Global.Grasshopper
 
         Public ReadOnly Property DataCount As Integer
             Get
-                Return AllData.Count
+                Return Branches.Values.Sum(Function(b) b.Count)
             End Get
         End Property
     End Class

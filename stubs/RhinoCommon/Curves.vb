@@ -31,8 +31,8 @@ Namespace Global.Rhino.Geometry
             Return s
         End Function
 
-        Private Function ParameterAtLength(s As Double) As Double
-            Return D.T0 + s / Lengths.Last * D.Length
+        Private Function ParameterAtLength(s As Double, total As Double) As Double
+            Return D.T0 + s / total * D.Length
         End Function
 
         Public Function PointAt(t As Double) As Point3d
@@ -87,15 +87,16 @@ Namespace Global.Rhino.Geometry
             Dim total As Double = Lengths.Last
             Dim ts As New List(Of Double)
             For k As Integer = 0 To CInt(Math.Floor(total / segmentLength + 0.000000001))
-                If includeEnds Or (k > 0 And k * segmentLength < total) Then ts.Add(ParameterAtLength(Math.Min(k * segmentLength, total)))
+                If includeEnds Or (k > 0 And k * segmentLength < total) Then ts.Add(ParameterAtLength(Math.Min(k * segmentLength, total), total))
             Next
             Return ts.ToArray
         End Function
 
         Public Function DivideByCount(segmentCount As Integer, includeEnds As Boolean) As Double()
+            Dim total As Double = Lengths.Last
             Dim ts As New List(Of Double)
             For k As Integer = 0 To segmentCount
-                If includeEnds Or (k > 0 And k < segmentCount) Then ts.Add(ParameterAtLength(k * Lengths.Last / segmentCount))
+                If includeEnds Or (k > 0 And k < segmentCount) Then ts.Add(ParameterAtLength(k * total / segmentCount, total))
             Next
             Return ts.ToArray
         End Function
@@ -111,7 +112,7 @@ Namespace Global.Rhino.Geometry
             For k As Integer = 1 To cuts.Count - 1
                 Dim pts As New List(Of Point3d) From {PointAt(cuts(k - 1))}
                 For i As Integer = 0 To Points.Count - 1
-                    Dim ti As Double = ParameterAtLength(s(i))
+                    Dim ti As Double = ParameterAtLength(s(i), s.Last)
                     If ti > cuts(k - 1) + eps And ti < cuts(k) - eps Then pts.Add(Points(i))
                 Next
                 pts.Add(PointAt(cuts(k)))
