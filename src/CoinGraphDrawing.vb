@@ -157,9 +157,10 @@ Public Class CoinGraphDrawing
     'Bear in mind that performance always depends on getting all vairable names be sectioned from one another. 
     'This is more important when we point to something in Grasshopper.
     Public Sub Result_Force(Vertices As List(Of Point3d), Att_Force As List(Of List(Of Vector3d)), Rep_Force As List(Of List(Of Vector3d)), Tolerance As Double, ByRef NewVertices As List(Of Point3d), ByRef Repeat As Boolean)
-        ' On empty force sets or zero tolerance, NewVertices and Repeat keep their values. On the
-        ' first pass Repeat is still False, so the loop ends.
-        If Vertices.Count = 0 Or Att_Force.Count = 0 Or Rep_Force.Count = 0 Or Tolerance = 0 Then
+        ' On empty or missing force sets (a zero strength gives none) or zero tolerance,
+        ' NewVertices and Repeat keep their values. On the first pass Repeat is still False, so
+        ' the loop ends.
+        If Vertices.Count = 0 OrElse Att_Force Is Nothing OrElse Rep_Force Is Nothing OrElse Att_Force.Count = 0 OrElse Rep_Force.Count = 0 OrElse Tolerance = 0 Then
             Exit Sub
         Else
             ' Both force matrices are read as square, with one row and one column per vertex.

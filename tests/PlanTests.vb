@@ -51,7 +51,8 @@ Public Class PlanTests
     Public Sub ForceDirectedDrawingRelaxesDisksUntilTheyTouch()
         Dim printed = Run("l = LOL", "l.T = a b", "l.A = 100 100", "l.C = Red Blue",
                           "f = ForceDirectedDrawing", "f.G = {0} 1 {1} 0", "f.GV = (0,0,0) (12,0,0)", "f.Att = l.Att", "f.Act = true",
-                          "p = ForceDirectedDrawing", "p.G = {0} 1 {1} 0", "p.GV = (0,0,0) (12,0,0)", "p.Att = l.Att")
+                          "p = ForceDirectedDrawing", "p.G = {0} 1 {1} 0", "p.GV = (0,0,0) (12,0,0)", "p.Att = l.Att",
+                          "z = ForceDirectedDrawing", "z.G = {0} 1 {1} 0", "z.GV = (0,0,0) (12,0,0)", "z.Att = l.Att", "z.Act = true", "z.St_Atr = 0")
         Dim relaxed As String() = printed.Single(Function(l) l.StartsWith("f.NGV = ")).Substring(8).Split(" "c)
         Dim x0 As Double = Double.Parse(relaxed(0).Trim("("c, ")"c).Split(","c)(0), Globalization.CultureInfo.InvariantCulture)
         Dim x1 As Double = Double.Parse(relaxed(1).Trim("("c, ")"c).Split(","c)(0), Globalization.CultureInfo.InvariantCulture)
@@ -59,6 +60,8 @@ Public Class PlanTests
         Assert.Equal(6, (x0 + x1) / 2, 4)
         Assert.True(Integer.Parse(printed.Single(Function(l) l.StartsWith("f.Count = ")).Substring(10)) > 0)
         Assert.Contains("p.NGV = (0,0,0) (12,0,0)", printed)
+        ' A zero strength gives no force set, and the vertices stay where they are.
+        Assert.Contains("z.NGV = (0,0,0) (12,0,0)", printed)
     End Sub
 
     <Fact>
