@@ -97,7 +97,7 @@ Public Class Entropy
 
             ' With fewer than two nodes there is no other space to reach, so the component stops
             ' with an error.
-            If ((g Is Nothing) Or (Mp Is Nothing) Or (Dp Is Nothing) Or (g.Count <= 1) Or (Mp.DataCount <= 1) Or (Dp.Count <= 1)) Then
+            If ((g Is Nothing) Or (Mp Is Nothing) Or (Dp Is Nothing) Or (g.Count <= 1) Or (Mp.DataCount <= 1) Or (Dp.Count <= 1) Or (Dp.Count <> g.Count)) Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "The combination of the input graph, the depth table and depth-map does not make sense. Make sure you are taking the right inputs from an integration analysis component and you have not changed the data structures")
                 Exit Sub
             End If

@@ -42,10 +42,12 @@ Public Class AnalysisTests
     End Sub
 
     <Fact>
-    Public Sub EntropyOfASingleRowIsAnError()
-        Dim printed = Run("e = Entropy", "e.G = {0} 0", "e.DT = 0", "e.DM = 0")
+    Public Sub EntropyOfASingleRowOrOfADepthTableShorterThanTheGraphIsAnError()
+        Dim printed = Run("e = Entropy", "e.G = {0} 0", "e.DT = 0", "e.DM = 0",
+                          "i = Integration", "i.G = " & House, "s = Entropy", "s.G = " & House, "s.DT = {0} 0 1 {1} 1 0", "s.DM = i.DM")
         Assert.Contains("e.En =", printed)
         Assert.Contains(printed, Function(l) l.StartsWith("e: Error: The combination of the input graph, the depth table and depth-map does not make sense."))
+        Assert.Contains(printed, Function(l) l.StartsWith("s: Error: The combination of the input graph, the depth table and depth-map does not make sense."))
     End Sub
 
     <Fact>
