@@ -177,7 +177,10 @@ Public Class DimensionLess
         Next
 
         ' find all the vertices
-        Dim SegmentedSegments As Curve() = (Rec.ToNurbsCurve).Split(Ts.ToArray)
+        ' LineLine's parameters are normalized, so the axis curve is cut on a 0..1 domain.
+        Dim Axis As Curve = Rec.ToNurbsCurve
+        Axis.Domain = New Interval(0, 1)
+        Dim SegmentedSegments As Curve() = Axis.Split(Ts.ToArray)
         ' find midpoints
         Dim ResultV As New List(Of Point3d)
         ' One midpoint per interval between cuts, so the count equals the number of grid columns
@@ -220,7 +223,7 @@ Public Class DimensionLess
                 ' Square (i, j) has its corner at i*S along Y and j*S along X; with Nx = 3, index
                 ' 4 is row 1, column 1.
                 Dim pt As Point3d = sp + S * i * P.YAxis + S * j * P.XAxis
-                Dim nPlane As Plane = Plane.WorldXY
+                Dim nPlane As Plane = P
                 nPlane.Origin = pt
                 SGrid.Add(New Rectangle3d(nPlane, S, S).ToNurbsCurve)
 

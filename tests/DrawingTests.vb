@@ -82,6 +82,10 @@ Public Class DrawingTests
         Assert.Equal(6, grid.Count)
         Assert.Equal(New Point3d(2, 2, 0), grid(4).PointAtStart)
         Assert.Equal(New Point3d(4, 0, 0), grid(2).PointAtStart)
+        ' On a plane turned a quarter, each square is drawn along the plane's axes too.
+        Dim turned As List(Of Curve) = New DimensionLess().SquareGrid(New Plane(New Point3d(0, 0, 0), New Vector3d(0, 1, 0), New Vector3d(-1, 0, 0)), 2, 3, 2)
+        Assert.Equal(New Point3d(0, 2, 0), turned(0).DuplicateSegments()(0).PointAtEnd)
+        Assert.Equal(New Point3d(-2, 4, 0), turned(1).DuplicateSegments()(1).PointAtEnd)
     End Sub
 
     <Fact>
