@@ -59,7 +59,7 @@ Public Class JustifiedGraph
         pManager.AddGenericParameter("Attributes", "Att", " A list of lists containing name, area and color attributes of the disks", GH_ParamAccess.list)
         pManager.AddIntegerParameter("Depth Table", "DT", "A datatree containing depth values, in branches corresponding to every node as a point of view", GH_ParamAccess.tree)
 
-        ' Attributes are optional; with fewer than two items JAtt falls back to index labels, a
+        ' Attributes are optional; with fewer than three items JAtt falls back to index labels, a
         ' fixed area and one colour.
         pManager.Param(5).Optional = True
 
@@ -78,7 +78,7 @@ Public Class JustifiedGraph
         Dim DTi As GH_Structure(Of GH_Integer) = Nothing
         If (Not DA.GetDataTree(4, DTi)) Then Return
         Dim Att As New List(Of Grasshopper.Kernel.Types.GH_ObjectWrapper)
-        If (Not DA.GetDataList(5, Att)) Then Return
+        DA.GetDataList(5, Att)
 
         Dim ID As Integer = 0
         DA.GetData(0, ID)
@@ -118,6 +118,10 @@ Public Class JustifiedGraph
         ' DList receives the distinct depths in ascending order, and WDp(k) the indices of the
         ' nodes at depth k.
         OfDepth(G, DMap, ID, DList, WDp)
+        If DList Is Nothing Then
+            AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "The viewpoint index must be a node of the graph, and the depth table must have one branch per node.")
+            Return
+        End If
         Dim DTexts As New List(Of String)
         If (Not DList Is Nothing) Then
             For Each l As Integer In DList
@@ -271,7 +275,7 @@ Public Class JustifiedGraph
         Dim Cols As New List(Of System.Drawing.Color)
 
         ' The default area π*DSize/9 gives a radius of √(DSize/9); DSize 9 gives radius 1.
-        If (Att Is Nothing Or Att.Count <= 1) Then
+        If (Att Is Nothing Or Att.Count <= 2) Then
             Dim T1 As New List(Of String)
             Dim Ar1 As New List(Of Double)
             Dim C1 As New List(Of System.Drawing.Color)

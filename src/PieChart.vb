@@ -70,7 +70,7 @@ Public Class PieChart
             Dim pl As New Plane
             If Not DA.GetData(0, pl) Then pl = Plane.WorldXY
             Dim r As Double
-            If Not DA.GetData(2, r) Then r = 10.0
+            If Not DA.GetData(2, r) Or r = 0 Then r = 10.0
 
             Dim Names As New List(Of String)
             ' Attribute order is names, areas, colours, as GraphFromLinks emits them; each item
@@ -113,10 +113,8 @@ Public Class PieChart
             Dim middleline As New Line(pl.Origin, c.PointAt(Cumm(Normalize(Areas))(0) * 2 * Math.PI / 2))
             List_of_Textlocations.Add(middleline.PointAt(0.5))
 
-            ' The text baseline points from the anchor outwards along the radius, with Z dropped.
-            Dim xdirection As New Vector3d(middleline.PointAt(1).X - middleline.PointAt(0.5).X, _
-                                         middleline.PointAt(1).Y - middleline.PointAt(0.5).Y, _
-                                         0)
+            ' The text baseline points from the anchor outwards along the radius, in the chart plane.
+            Dim xdirection As Vector3d = middleline.PointAt(1) - middleline.PointAt(0.5)
             ' Perpendicular to the baseline within the plane, so the text lies flat on the chart.
             Dim ydirection As Vector3d = Rhino.Geometry.Vector3d.CrossProduct(pl.ZAxis, xdirection)
 
@@ -130,9 +128,7 @@ Public Class PieChart
                 Breps.Add(RevSurface.Create(New Line(pl.Origin, pl.XAxis, r), New Line(pl.Origin, pl.ZAxis, 1), Cumm(Normalize(Areas))(i - 1) * 2 * Math.PI, Cumm(Normalize(Areas))(i) * 2 * Math.PI))
                 Dim middlelinei As New Line(pl.Origin, c.PointAt((Cumm(Normalize(Areas))(i - 1) * 2 * Math.PI + Cumm(Normalize(Areas))(i) * 2 * Math.PI) / 2))
                 List_of_Textlocations.Add(middlelinei.PointAt(0.5))
-                Dim xdirectioni As New Vector3d(middlelinei.PointAt(1).X - middlelinei.PointAt(0.5).X, _
-                                         middlelinei.PointAt(1).Y - middlelinei.PointAt(0.5).Y, _
-                                         0)
+                Dim xdirectioni As Vector3d = middlelinei.PointAt(1) - middlelinei.PointAt(0.5)
                 Dim ydirectioni As Vector3d = Rhino.Geometry.Vector3d.CrossProduct(pl.ZAxis, xdirectioni)
 
                 labelPlanes.Add(New Rhino.Geometry.Plane(List_of_Textlocations(i), xdirectioni, ydirectioni))
@@ -161,7 +157,7 @@ Public Class PieChart
     ''' Running total, e.g. {0.25, 0.75} gives {0.25, 1.0}. Empty input returns Nothing.
     ''' </summary>
     Function Cumm(ByVal x As List(Of Double)) As List(Of Double)
-        If x Is Nothing Or x.Count = 0 Then
+        If x Is Nothing OrElse x.Count = 0 Then
             Return Nothing
         End If
         Dim cum As New List(Of Double)

@@ -42,12 +42,22 @@ Public Class DrawingTests
     End Sub
 
     <Fact>
+    Public Sub JustifiedGraphWithoutAttributesLabelsByIndexAndRefusesAViewpointOutsideTheGraph()
+        Dim printed = Run(Spaces.Take(9).Concat({"k = JustifiedGraph", "k.G = " & House, "k.DT = i.DT", "k.Att = l.Att", "k.VPI = 5"}).ToArray)
+        Assert.Contains("j: Draw3dText 3 White (0,20,0) 0.527", printed)
+        Assert.Contains("j: DrawBrepShaded DarkSalmon 3.4905", printed)
+        Assert.Contains("k: Error: The viewpoint index must be a node of the graph, and the depth table must have one branch per node.", printed)
+    End Sub
+
+    <Fact>
     Public Sub PieSlicesFollowTheAreas()
-        Dim printed = Run("l = LOL", "l.T = A B", "l.A = 1 3", "l.C = Red Blue", "p = Pie", "p.Att = l.Att", "p.R = 10", "q = Pie", "q.Att = l.Att", "q.P = (0,0,5)")
+        Dim printed = Run("l = LOL", "l.T = A B", "l.A = 1 3", "l.C = Red Blue", "p = Pie", "p.Att = l.Att", "p.R = 10", "q = Pie", "q.Att = l.Att", "q.P = (0,0,5)", "z = Pie", "z.Att = l.Att", "z.R = 0")
         Assert.Equal({"p: DrawBrepShaded Red 78.5358", "p: Draw3dText A White (3.5355,3.5355,0) 1",
                       "p: DrawBrepShaded Blue 235.6075", "p: Draw3dText B White (-3.5355,-3.5355,0) 1"}, printed.Where(Function(l) l.StartsWith("p: ")))
         Assert.Contains("q: Draw3dText B White (-3.5355,-3.5355,5) 1", printed)
         Assert.Contains("q: DrawBrepShaded Blue 235.6075", printed)
+        ' A radius of 0 stands for the default of 10.
+        Assert.Contains("z: Draw3dText A White (3.5355,3.5355,0) 1", printed)
     End Sub
 
     <Fact>
