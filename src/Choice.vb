@@ -50,7 +50,7 @@ Public Class Choice
 	Protected Overrides Sub RegisterInputParams(ByVal pManager As GH_InputParamManager)
 		pManager.AddIntegerParameter("Graph", "G", "A graph on which you want to perform this analysis", GH_ParamAccess.tree)
 		pManager.AddGenericParameter("Attributes", "Att", "(Optional)Put labels, areas and colors" +
-										" as an attribute LOL, if you want to get a legned for your analysis.", GH_ParamAccess.item)
+										" as an attribute LOL, if you want to get a legned for your analysis.", GH_ParamAccess.list)
 		' The graph alone is enough; legend tags then fall back to node indices.
 		pManager(1).Optional = True
 	End Sub
