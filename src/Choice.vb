@@ -122,7 +122,7 @@ Public Class Choice
 			Dim Report As New List(Of String)
 			Dim NmCh As New List(Of Double)
 			For i As Integer = 0 To Choice.Count - 1
-				NmCh.Add(0.001 * Convert.ToDouble(Math.Round(1000 * Choice(i))))
+				NmCh.Add(0.001 * Math.Round(1000 * Choice(i)))
 				' tags must have at least as many entries as Choice.
 				Report.Add(String.Format("{0}: {1}", tags(i), NmCh(i)))
 			Next
@@ -287,7 +287,7 @@ Public Class Choice
 			Next
 		Else
 			For Each o As Double In x
-				R.Add(CDbl(((o - d.T0) / d.Length) * TD.Length + TD.T0))
+				R.Add(((o - d.T0) / d.Length) * TD.Length + TD.T0)
 			Next
 		End If
 		Return R

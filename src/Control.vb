@@ -138,7 +138,7 @@ Public Class Control
             Next
         Else
             For Each value In x
-                F.Add(CDbl((value - SD.T0) / SD.Length * TD.Length + TD.T0))
+                F.Add((value - SD.T0) / SD.Length * TD.Length + TD.T0)
             Next
         End If
         Return F

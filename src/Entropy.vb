@@ -195,7 +195,7 @@ Public Class Entropy
             Next
         Else
             For Each value In x
-                F.Add(CDbl((value - SD.T0) / SD.Length * TD.Length + TD.T0))
+                F.Add((value - SD.T0) / SD.Length * TD.Length + TD.T0)
             Next
         End If
         Return F
