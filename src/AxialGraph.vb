@@ -66,10 +66,7 @@ Public Class AxialGraph
 
             ' Label height is one tenth of the mean line length, e.g. lengths 40 and 60 give 50 /
             ' 10 = 5.
-            Dim fsize_change As Double = (dist.Sum) / (edges.Count) / 10
-
-            fontsize = 0
-            fontsize = fsize_change
+            fontsize = (dist.Sum) / (edges.Count) / 10
 
             ' Labels and locations are filled together with one entry per line, so the draw loops
             ' can index both by the same i.
@@ -113,7 +110,6 @@ Public Class AxialGraph
                 Else
 
                     anyIsolated = True
-                    anyIsolated = anyIsolated Or anyIsolated '<--- indicates that we have also found isolated lines.
                     isolatedLines.Add(i)
 
                 End If
@@ -156,8 +152,6 @@ Public Class AxialGraph
     Public Overrides Sub DrawViewportWires(args As IGH_PreviewArgs)
 
         For i = 0 To locations.Count - 1
-            Dim DrawLocation As Plane = Plane.WorldXY
-            DrawLocation.Origin = locations(i)
             args.Display.DrawPoint(locations(i), Drawing.Color.Blue)
         Next
 

@@ -105,7 +105,6 @@ Public Class Choice
 			For i As Integer = 0 To ConnList.Count - 1
 				TxtChoice.Add(i)
 			Next
-			Dim EmptyAtt As New List(Of String)
 		End If
 		ChCol = New List(Of Color)
 		ChTag = New List(Of String)

@@ -66,9 +66,7 @@ Public Class CoinGraphDrawing
         Dim AttributesOGraph As New List(Of GH_ObjectWrapper) 'illustrates a list of lists with attributes on: code, area and color
 
         Dim NewVertices As List(Of Point3d)
-        Dim TextIn As New List(Of String)
         Dim AreaIn As New List(Of Double)
-        Dim ColorIn As New List(Of Color)
         Dim Repeat As Boolean
 
 
@@ -167,7 +165,6 @@ Public Class CoinGraphDrawing
             Dim FinalIndex As Integer = Vertices.Count - 1
             'we don't iterate inside the loop to not to reveal the interference between relaxing springs that takes place before the foces come to act
             Dim ForceMatched As New List(Of List(Of Vector3d))
-            Dim ForceTotal As New List(Of Vector3d)
             Dim ForcedVertices As New List(Of Point3d)
             Dim TotalLength_TotalForce As Double
 
@@ -191,9 +188,6 @@ Public Class CoinGraphDrawing
                     ' The row sum is the net force on this vertex from all others.
                     TotalForce_VINDEXED = ForceMatched(index_Vertices)(index_V_Targeted) + TotalForce_VINDEXED
                 Next
-
-                'All the vecotrs in this case are equivalent beacuse our edges a considered as springs with minimum possible length.
-                ForceTotal.Add(TotalForce_VINDEXED)
 
                 'adding forces to the final set of vertices.
                 ForcedVertices.Add(Vertices(index_Vertices) + TotalForce_VINDEXED)

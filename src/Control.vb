@@ -102,7 +102,6 @@ Public Class Control
         ' An infinite value leaves both the colour and tag lists empty.
         If Ctrl.ToArray.Max = System.Double.PositiveInfinity Then Exit Sub
         Dim conCondText As New List(Of String)
-        Dim MaterialColors As New List(Of GH_Material)
         Dim conVal As New List(Of Double)
         For i = 0 To Ctrl.Count - 1
             ' Rounds to three decimals for the legend, e.g. 0.83333 becomes 0.833.
@@ -128,8 +127,6 @@ Public Class Control
         If x.Item(x.Count - 1) = System.Double.PositiveInfinity Then Return Nothing
 
         Dim SD As New Interval(Temp(0), Temp(Temp.Count - 1))
-        Dim SourceL = SD.Length
-        Dim TargetL = TD.Length
         ' Equal values give a zero-length source interval, so all of them map to the target
         ' midpoint instead of dividing by zero.
         If SD.Length = 0 Then

@@ -185,8 +185,6 @@ Public Class Entropy
         ' The source interval runs from the sorted minimum to the maximum, so values 2, 4, 6 map
         ' onto 0..1 as 0, 0.5, 1.
         Dim SD As New Interval(Temp(0), Temp(Temp.Count - 1))
-        Dim SourceL = SD.Length
-        Dim TargetL = TD.Length
         ' When every value is equal the source length is zero. All values then go to the target
         ' midpoint, which avoids dividing by zero.
         If SD.Length = 0 Then

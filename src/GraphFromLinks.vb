@@ -157,7 +157,6 @@ Public Class GraphFromLinks
             DA.SetDataTree(0, tree1)
             Dim out As New List(Of Object)
             Dim boundingsphereout As Sphere = Sphere.FitSphereToPoints(vertices)
-            Dim fonts As Double = boundingsphereout.Radius / 10
             Dim angles As New List(Of Double)
             ' Values are i/(n+1), which stay strictly inside 0..1. For n = 3 they are 0.25, 0.5
             ' and 0.75.
@@ -195,16 +194,8 @@ Public Class GraphFromLinks
                 normalizedAreas(i) = areas(i) / TotalAr * s
 
             Next
-            Dim convertedtolist As List(Of Double) = normalizedAreas.ToList
-            out.Add(convertedtolist)
+            out.Add(normalizedAreas.ToList)
             out.Add(RainbowColors(angles))
-            Dim attout As New List(Of Object)
-            Dim lb As New List(Of String)
-            Dim ar As New List(Of Double)
-            Dim colors As New List(Of Color)
-            attout.Add(lb)
-            attout.Add(ar)
-            attout.Add(colors)
             DA.SetDataList(2, out)
         End If
     End Sub

@@ -116,10 +116,9 @@ Public Class Integration
                 ' Spaces the search never reaches keep depth 0, the same as the root, so they
                 ' add nothing to the total below.
                 DepthValues.Branch(bug).AddRange(Dtree)
-                Dim dtreearay() As Integer = Dtree.ToArray
                 ' The total depth from this root, e.g. a leaf of a 5-space star has depths
                 ' 1,0,2,2,2 = 7.
-                BFS_Subtraversal_Counts.Add(dtreearay.Sum)
+                BFS_Subtraversal_Counts.Add(Dtree.Sum)
                 ' Mean depth, total over n-1: 7/4 = 1.75.
                 RA.Add(BFS_Subtraversal_Counts(bug) / (SpacesCount - 1))
                 ' Relative asymmetry 2(MD-1)/(n-2): 2*0.75/3 = 0.5. This list, not the one
@@ -153,7 +152,6 @@ Public Class Integration
                 For i As Integer = 0 To GGraph.Count - 1
                     Tags.Add(i)
                 Next
-                Dim someNothingness As New List(Of String)
                 '[END] [TAG AND COLOR DECISION] 
 
             End If
@@ -241,7 +239,6 @@ Public Class Integration
 
         Else
             Dim bitTags As New List(Of String)
-            Dim bitCols As New List(Of GH_Material)
             Dim ScaledNumbers As New List(Of Double)
             For k As Integer = 0 To Integration.Count - 1
                 ' Rounds to three decimals for the tag text, e.g. 0.70423 becomes 0.704.
@@ -276,8 +273,6 @@ Public Class Integration
                 Return Nothing
             Else
                 Dim SD As New Interval(is_orginal(0), is_orginal(is_orginal.Count - 1))
-                Dim sl As Double = SD.Length
-                Dim tl As Double = TD.Length
 
                 ' When all values are equal, each maps to the middle of TD. For (1,0) that is
                 ' -1/2 + 1 = 0.5.

@@ -308,7 +308,6 @@ Public Class JustifiedGraph
 
         For i As Integer = 0 To WD.Count - 1
             For j As Integer = 0 To WD(i).Count - 1
-                Dim x As Double = Ar(WD(i)(j))
                 LAs.Add(Ar(WD(i)(j)))
                 txts.Add(Tex(WD(i)(j)))
                 ' The radius √(area/π) makes the disk's area equal the given area.
@@ -316,7 +315,6 @@ Public Class JustifiedGraph
                 Dim crb As NurbsCurve = bub.ToNurbsCurve
 
                 ' Extruding the circle to its own centre yields a flat disk surface.
-                Dim tSrf As Surface = Surface.CreateExtrusionToPoint(crb, L(i)(j).Origin)
                 Dim bSrf As Brep = Brep.CreateFromSurface(Surface.CreateExtrusionToPoint(crb, L(i)(j).Origin))
                 bSrf.Flip()
                 Bubs.Add(bSrf)

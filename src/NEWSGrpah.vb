@@ -221,7 +221,6 @@ Public Class NEWSGrpah
             DA.SetDataTree(0, GraphTree)
             Dim OutPutData As New List(Of Object)
             Dim bsphere As Sphere = Sphere.FitSphereToPoints(NewVertices)
-            Dim Size As Double = bsphere.Radius / 10
             Dim HueNumbers As New List(Of Double)
             For i As Integer = 1 To NewVertices.Count - 4
                 ' Hues lie strictly between 0 and 1; for four spaces they are 0.2, 0.4, 0.6 and
@@ -279,14 +278,6 @@ Public Class NEWSGrpah
             OutPutData.Add(AreaPartial)
             OutPutData.Add(RandomColors)
             '---------------------------------------------
-            Dim Attributes As New List(Of Object)
-            Dim AttributeNames As New List(Of String)
-            Dim AttributeValues As New List(Of Double)
-            Dim AttributeColor As New List(Of Color)
-            '---------------------------------------------
-            Attributes.Add(AttributeNames)
-            Attributes.Add(AttributeValues)
-            Attributes.Add(AttributeColor)
 
             ' The Attributes output holds three lists in this order: labels, areas and colours,
             ' each indexed like GraphVertices.

@@ -85,12 +85,9 @@ Public Class PieChart
             Dim Cols As New List(Of Color)
             Cols = CType(Att(2).Value, List(Of Color))
 
-            Dim grasshoppermats As New List(Of GH_Material)
-
             Dim dispmats As New List(Of Rhino.Display.DisplayMaterial)
             For Each Col As Color In Cols
                 dispmats.Add(New DisplayMaterial(Col))
-                grasshoppermats.Add(New GH_Material(New DisplayMaterial(Col)))
             Next
 
             Dim Breps As New List(Of Rhino.Geometry.Surface)

@@ -118,11 +118,4 @@ Namespace Global.Grasshopper.Kernel.Types
         End Sub
     End Class
 
-    Public Class GH_Material
-        Public Property Value As Rhino.Display.DisplayMaterial
-        Public Sub New(material As Rhino.Display.DisplayMaterial)
-            Value = material
-        End Sub
-    End Class
-
 End Namespace
