@@ -96,50 +96,49 @@ Public Class Integration
             Dim DepthValues As New DataTree(Of Integer)
             Dim DepthRecord As New DataTree(Of Integer)
             Dim DepthLevelsBFS As New DataTree(Of Integer)
-            Dim BFS_Subtraversal_Counts As New List(Of Integer)
+            Dim TotalDepths As New List(Of Integer)
+            Dim MD As New List(Of Double)
             Dim RA As New List(Of Double)
-            Dim TD As New List(Of Double)
             Dim RRA As New List(Of Double)
             Dim ITGLV As New List(Of Double)
 
 
             ' Each space in turn is the root of one full traversal.
-            For bug As Integer = 0 To GGraph.Count - 1
-                DepthValues.EnsurePath(bug)
-                DepthLevelsBFS.EnsurePath(bug)
+            For root As Integer = 0 To GGraph.Count - 1
+                DepthValues.EnsurePath(root)
+                DepthLevelsBFS.EnsurePath(root)
 
                 Dim Ord As List(Of Integer) = Nothing
-                Dim Dol As DataTree(Of Integer) = Nothing
-                Dim Dtree As List(Of Integer) = Nothing
-                BFS_All_V(GGraph, bug, Ord, Dol, Dtree)
-                DepthLevelsBFS.Branch(bug).AddRange(Ord)
+                Dim Levels As DataTree(Of Integer) = Nothing
+                Dim Depths As List(Of Integer) = Nothing
+                BFS_All_V(GGraph, root, Ord, Levels, Depths)
+                DepthLevelsBFS.Branch(root).AddRange(Ord)
                 ' Spaces the search never reaches keep depth 0, the same as the root, so they
                 ' add nothing to the total below.
-                DepthValues.Branch(bug).AddRange(Dtree)
+                DepthValues.Branch(root).AddRange(Depths)
                 ' The total depth from this root, e.g. a leaf of a 5-space star has depths
                 ' 1,0,2,2,2 = 7.
-                BFS_Subtraversal_Counts.Add(Dtree.Sum)
+                TotalDepths.Add(Depths.Sum)
                 ' Mean depth, total over n-1: 7/4 = 1.75.
-                RA.Add(BFS_Subtraversal_Counts(bug) / (SpacesCount - 1))
-                ' Relative asymmetry 2(MD-1)/(n-2): 2*0.75/3 = 0.5. This list, not the one
-                ' above, goes to the RA output.
-                TD.Add(2 * (RA(bug) - 1) / (SpacesCount - 2))
+                MD.Add(TotalDepths(root) / (SpacesCount - 1))
+                ' Relative asymmetry 2(MD-1)/(n-2): 2*0.75/3 = 0.5.
+                RA.Add(2 * (MD(root) - 1) / (SpacesCount - 2))
                 ' 0.5/0.352 ≈ 1.42.
-                RRA.Add(TD(bug) / Dk)
+                RRA.Add(RA(root) / Dk)
                 ' 1/1.42 ≈ 0.704. A root at depth 1 from every other space, such as the star's
                 ' centre, has relative asymmetry 0, so its integration is positive infinity.
-                ITGLV.Add(1 / RRA(bug))
+                ITGLV.Add(1 / RRA(root))
 
                 ' DepthRecord paths are {root, depth}, and each branch lists the spaces at
                 ' that depth from the root.
-                For filin As Integer = 0 To Dol.BranchCount - 1
-                    DepthRecord.EnsurePath(bug, filin)
-                    DepthRecord.Branch(bug, filin).AddRange(Dol.Branch(filin))
+                For depth As Integer = 0 To Levels.BranchCount - 1
+                    DepthRecord.EnsurePath(root, depth)
+                    DepthRecord.Branch(root, depth).AddRange(Levels.Branch(depth))
                 Next
             Next
             DA.SetDataTree(0, DepthValues)
             DA.SetDataTree(1, DepthRecord)
-            DA.SetDataList(2, TD)
+            DA.SetDataList(2, RA)
             DA.SetDataList(3, ITGLV)
 
             '[START] [TAG AND COLOR DECISION] 
@@ -265,14 +264,14 @@ Public Class Integration
         Else
 
             Dim y As New List(Of Double)
-            Dim is_orginal As New List(Of Double)
-            is_orginal.AddRange(x)
-            is_orginal.Sort()
+            Dim sorted As New List(Of Double)
+            sorted.AddRange(x)
+            sorted.Sort()
 
             If x(x.Count - 1) = Double.PositiveInfinity Then
                 Return Nothing
             Else
-                Dim SD As New Interval(is_orginal(0), is_orginal(is_orginal.Count - 1))
+                Dim SD As New Interval(sorted(0), sorted(sorted.Count - 1))
 
                 ' When all values are equal, each maps to the middle of TD. For (1,0) that is
                 ' -1/2 + 1 = 0.5.
