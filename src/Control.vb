@@ -46,21 +46,21 @@ Public Class Control
 
     Protected Overrides Sub SolveInstance(ByVal DA As Grasshopper.Kernel.IGH_DataAccess)
 
-        Dim Ctrl As New GH_Structure(Of GH_Integer)
+        Dim GraphTree As New GH_Structure(Of GH_Integer)
         Dim Attribute As New List(Of GH_ObjectWrapper)
         Dim Lbl As New List(Of String)
 
-        If (DA.GetDataTree(0, Ctrl)) Then
+        If (DA.GetDataTree(0, GraphTree)) Then
             Dim g As New List(Of List(Of Integer))
             ' Each branch becomes one node's neighbour list. A node's index is the order of its
             ' path in the tree, and every entry must be a valid index into that order.
-            For Each p As GH_Path In Ctrl.Paths
-                Dim HH As New List(Of Integer)
-                For Each expr As GH_Integer In Ctrl.Branch(p)
-                    HH.Add(expr.Value)
+            For Each p As GH_Path In GraphTree.Paths
+                Dim Neighbours As New List(Of Integer)
+                For Each item As GH_Integer In GraphTree.Branch(p)
+                    Neighbours.Add(item.Value)
                 Next
 
-                g.Add(HH)
+                g.Add(Neighbours)
             Next
 
             Dim CT As New List(Of Double)
@@ -114,7 +114,7 @@ Public Class Control
         Dim RGB As New List(Of System.Drawing.Color)
         ' Colours are relative: the lowest control maps to one end of the grey gradient and the
         ' highest to the other.
-        RGB.AddRange(ColorGradientRB(Remap(Ctrl, New Interval(0, 1))))
+        RGB.AddRange(ColorGradientGrey(Remap(Ctrl, New Interval(0, 1))))
         CCol = RGB
     End Sub
 
@@ -144,7 +144,7 @@ Public Class Control
     ''' <summary>
     ''' Maps each 0..1 value linearly onto the grey-scale gradient. Nothing in gives Nothing out.
     ''' </summary>
-    Function ColorGradientRB(x As List(Of Double)) As List(Of Color)
+    Function ColorGradientGrey(x As List(Of Double)) As List(Of Color)
         If x Is Nothing Then Return Nothing
         Dim Cg = GH_Gradient.GreyScale()
         Cg.Linear = True

@@ -53,7 +53,7 @@ Public Class Entropy
 
     Protected Overrides Sub SolveInstance(ByVal DA As Grasshopper.Kernel.IGH_DataAccess)
 
-        Dim Ent As New Grasshopper.Kernel.Data.GH_Structure(Of GH_Integer)
+        Dim GraphTree As New Grasshopper.Kernel.Data.GH_Structure(Of GH_Integer)
         Dim Attribute As New List(Of GH_ObjectWrapper)
         Dim Lbl As New List(Of String)
 
@@ -62,27 +62,27 @@ Public Class Entropy
 
         ' All three trees must be read, or nothing is output. The plain And runs every GetDataTree
         ' call before testing the results.
-        If ((DA.GetDataTree(0, Ent)) And (DA.GetDataTree(2, DepthTable)) And (DA.GetDataTree(3, DepthMap))) Then
+        If ((DA.GetDataTree(0, GraphTree)) And (DA.GetDataTree(2, DepthTable)) And (DA.GetDataTree(3, DepthMap))) Then
             Dim g As New List(Of List(Of Integer))
             ' Each branch becomes one node's neighbour list, so a node's index is the order of its
             ' path in the tree, not the path value.
-            For Each p As GH_Path In Ent.Paths
-                Dim HH As New List(Of Integer)
-                For Each expr As GH_Integer In Ent.Branch(p)
-                    HH.Add(expr.Value)
+            For Each p As GH_Path In GraphTree.Paths
+                Dim Neighbours As New List(Of Integer)
+                For Each item As GH_Integer In GraphTree.Branch(p)
+                    Neighbours.Add(item.Value)
                 Next
 
-                g.Add(HH)
+                g.Add(Neighbours)
             Next
 
             Dim Dp As New List(Of List(Of Integer))
             For Each p As GH_Path In DepthTable.Paths
-                Dim HH As New List(Of Integer)
-                For Each expr As GH_Integer In DepthTable.Branch(p)
-                    HH.Add(expr.Value)
+                Dim Depths As New List(Of Integer)
+                For Each item As GH_Integer In DepthTable.Branch(p)
+                    Depths.Add(item.Value)
                 Next
 
-                Dp.Add(HH)
+                Dp.Add(Depths)
             Next
 
             ' The depth map keeps its paths because counts are looked up later by the {node,
@@ -90,8 +90,8 @@ Public Class Entropy
             Dim Mp As New Grasshopper.DataTree(Of Integer)
             For Each p As GH_Path In DepthMap.Paths
                 Mp.EnsurePath(p)
-                For Each expr As GH_Integer In DepthMap.Branch(p)
-                    Mp.Branch(p).Add(expr.Value)
+                For Each item As GH_Integer In DepthMap.Branch(p)
+                    Mp.Branch(p).Add(item.Value)
                 Next
             Next
 
