@@ -176,8 +176,8 @@ Public Class Choice
 	End Sub
 	Public Function AllWalks(Previous As Grasshopper.DataTree(Of Integer)) As Grasshopper.DataTree(Of String)
 		If Previous Is Nothing Then Return Nothing
-		Dim Previous_W As Grasshopper.DataTree(Of String) = New Grasshopper.DataTree(Of String)
-		Dim PreviousW As Grasshopper.DataTree(Of String) = New Grasshopper.DataTree(Of String)
+		Dim LastSteps As Grasshopper.DataTree(Of String) = New Grasshopper.DataTree(Of String)
+		Dim CompleteWalks As Grasshopper.DataTree(Of String) = New Grasshopper.DataTree(Of String)
 		Dim Current As Integer = Nothing
 		Dim i As Integer = Nothing
 		Dim Num As Integer = 0
@@ -190,26 +190,26 @@ Public Class Choice
 		For Current = 0 To Num
 			For i = 0 To Num
 				If Previous.PathExists({Current, i}) Then
-					Previous_W.EnsurePath({Current, i})
-					PreviousW.EnsurePath({Current, i})
+					LastSteps.EnsurePath({Current, i})
+					CompleteWalks.EnsurePath({Current, i})
 					For Each node As Integer In Previous.Branch({Current, i})
-						Previous_W.Branch({Current, i}).Add(String.Join(",", {node, i}.ToList))
+						LastSteps.Branch({Current, i}).Add(String.Join(",", {node, i}.ToList))
 					Next
-					Dim g As List(Of String) = Previous_W.Branch({Current, i})
-					Dim GNoD As List(Of String) = CompletePaths(g, Current, i, Previous)
-					Dim Ng As New List(Of String)
-					For z As Integer = 0 To GNoD.Count - 1
+					Dim g As List(Of String) = LastSteps.Branch({Current, i})
+					Dim Completed As List(Of String) = CompletePaths(g, Current, i, Previous)
+					Dim UniqueWalks As New List(Of String)
+					For z As Integer = 0 To Completed.Count - 1
 						' Keeps only walks that begin at the origin, each once. This discards the
 						' repeated and partially extended entries that CompletePaths returns.
-						If Not Ng.Contains(GNoD(z)) And CInt(GNoD(z).Split(",")(0)) = Current Then
-							Ng.Add(GNoD(z))
+						If Not UniqueWalks.Contains(Completed(z)) And CInt(Completed(z).Split(",")(0)) = Current Then
+							UniqueWalks.Add(Completed(z))
 						End If
 					Next
-					PreviousW.Branch({Current, i}).AddRange(Ng)
+					CompleteWalks.Branch({Current, i}).AddRange(UniqueWalks)
 				End If
 			Next
 		Next
-		AllWalks = PreviousW
+		AllWalks = CompleteWalks
 	End Function
 	''' <summary>
 	''' Extends each partial walk backwards by prepending every shortest-path predecessor of its
@@ -220,12 +220,12 @@ Public Class Choice
 	''' </summary>
 	Public Function CompletePaths(ByVal inpaths As List(Of String), Origin As Integer, Destination As Integer, ByVal Previous As Grasshopper.DataTree(Of Integer)) As List(Of String)
 		Dim outpaths As New List(Of String)
-		Dim SIP As Boolean
-		SIP = True
+		Dim AllReachOrigin As Boolean
+		AllReachOrigin = True
 		For Each path As String In inpaths
-			SIP = path.Split(",").Contains(CStr(Origin)) And SIP
+			AllReachOrigin = path.Split(",").Contains(CStr(Origin)) And AllReachOrigin
 		Next
-		If SIP = True Then
+		If AllReachOrigin = True Then
 			Return inpaths
 		Else
 			For Each path As String In inpaths
@@ -233,12 +233,12 @@ Public Class Choice
 				For Each po As String In path.Split(",")
 					W.Add(CInt(po))
 				Next
-				Dim LLP As Integer = W(0)
-				If LLP = Origin Then
+				Dim FirstNode As Integer = W(0)
+				If FirstNode = Origin Then
 					outpaths.Add(path)
 					Exit For
 				Else
-					For Each p As Integer In Previous.Branch(New Integer() {Origin, LLP})
+					For Each p As Integer In Previous.Branch(New Integer() {Origin, FirstNode})
 						Dim WW As New List(Of Integer)
 						WW.AddRange(W)
 						WW.Insert(0, p)
