@@ -63,7 +63,7 @@ Public Class CoinGraphDrawing
         ' initialize some variables 
         Dim Vertices As New List(Of Point3d) 'List of points represending all nodes
         Dim GraphTree As GH_Structure(Of GH_Integer) = Nothing 'Graph is a tree of edges running betweeen nodes
-        Dim AttributesOGraph As New List(Of GH_ObjectWrapper) 'illustrates a list of lists with attributes on: code, area and color
+        Dim Attributes As New List(Of GH_ObjectWrapper) 'illustrates a list of lists with attributes on: code, area and color
 
         Dim NewVertices As List(Of Point3d)
         Dim AreaIn As New List(Of Double)
@@ -73,7 +73,7 @@ Public Class CoinGraphDrawing
         'feeding data into the empty value vaiables by previously initialized get-data functions.
         If DA.GetDataTree(0, GraphTree) _
             And DA.GetDataList(1, Vertices) _
-            And DA.GetDataList(2, AttributesOGraph) Then
+            And DA.GetDataList(2, Attributes) Then
 
 
 
@@ -83,35 +83,35 @@ Public Class CoinGraphDrawing
             ' with no neighbours.
             For Each path As GH_Path In GraphTree.Paths
                 Dim newlist As New List(Of Integer)
-                For Each GH_Integer As GH_Integer In GraphTree.Branch(path)
-                    newlist.Add(GH_Integer.Value)
+                For Each item As GH_Integer In GraphTree.Branch(path)
+                    newlist.Add(item.Value)
                 Next
                 Graph.Add(newlist)
             Next
 
 
-            Dim STR_T_Att As Double 'Area + the programme |Inputs from TextPanel|
-            Dim STR_T_Rep As Double 'Let's get the spatial requirements involved. Then we use this cell to illustrate the relationship between these areas.
-            Dim STR_T_Tolerance As Double 'tolerant difference which holds by equal setting for springs.
-            Dim CoinF_MaxIt As Integer 'Picks out the number of iterations we desire the springs to reach equilibrium.
+            Dim AttractionStrength As Double 'scales the pull of each link on its two disks.
+            Dim RepulsionStrength As Double 'scales the push between overlapping disks.
+            Dim ConvergenceTolerance As Double 'total movement below which the drawing counts as relaxed.
+            Dim MaxIterations As Integer 'Picks out the number of iterations we desire the springs to reach equilibrium.
 
-            'input values specified on text panel
-            DA.GetData(3, STR_T_Att)
-            DA.GetData(4, STR_T_Rep)
-            DA.GetData(5, STR_T_Tolerance)
-            DA.GetData(6, CoinF_MaxIt)
+            'input values, or their registered defaults
+            DA.GetData(3, AttractionStrength)
+            DA.GetData(4, RepulsionStrength)
+            DA.GetData(5, ConvergenceTolerance)
+            DA.GetData(6, MaxIterations)
 
             'Activation value for deciding on result print
-            Dim Activation_Press As Boolean = False 'by default, the activation is set to False mode.
+            Dim Active As Boolean = False 'by default, the activation is set to False mode.
             ' With Active False the loop below still runs one pass, but its result is dropped and
             ' the input vertices are passed through.
-            DA.GetData(7, Activation_Press)
+            DA.GetData(7, Active)
 
-            'A collection of the spaces which have been run by force directed!
-            Dim Skimming As New List(Of Point3d)
+            'The vertex positions that the last pass started from.
+            Dim PassVertices As New List(Of Point3d)
 
             'initializing collections for deeper evaluation
-            AreaIn = AttributesOGraph.Item(1).Value
+            AreaIn = Attributes.Item(1).Value
             ' AreaIn holds one area per vertex, so the area list must be at least as long as the
             ' graph.
             If Vertices.Count = 0 Then
@@ -123,21 +123,21 @@ Public Class CoinGraphDrawing
                 ' The count output receives the zero-based index of the last pass. Three passes
                 ' report 2.
                 Dim i As Integer = 0
-                ' The loop stops on convergence, on Active False, or once i passes CoinF_MaxIt.
+                ' The loop stops on convergence, on Active False, or once i passes MaxIterations.
                 ' With the default of 4000 that allows up to 4001 passes.
                 Do
-                    ' Result_Force gives NewVertices a new list, so Skimming keeps the positions
+                    ' Result_Force gives NewVertices a new list, so PassVertices keeps the positions
                     ' each pass starts from.
-                    If Activation_Press Then Skimming = NewVertices
+                    If Active Then PassVertices = NewVertices
                     DA.SetData(1, i)
                     ' Both force sets are built from the same positions before any vertex moves,
                     ' so the update does not depend on vertex order.
-                    Result_Force(NewVertices, SpringForce(Graph, NewVertices, AreaIn, STR_T_Att), RepulsionForce(Graph, NewVertices, AreaIn, STR_T_Rep), STR_T_Tolerance, NewVertices, Repeat)
+                    Result_Force(NewVertices, SpringForce(Graph, NewVertices, AreaIn, AttractionStrength), RepulsionForce(Graph, NewVertices, AreaIn, RepulsionStrength), ConvergenceTolerance, NewVertices, Repeat)
                     i += 1
-                Loop Until Repeat = False Or Activation_Press = False Or i > CoinF_MaxIt
+                Loop Until Repeat = False Or Active = False Or i > MaxIterations
 
-                If Activation_Press Then
-                    DA.SetDataList(0, Skimming)
+                If Active Then
+                    DA.SetDataList(0, PassVertices)
                 Else
                     DA.SetDataList(0, Vertices)
                 End If
@@ -243,9 +243,9 @@ Public Class CoinGraphDrawing
                         If F_Spring > 0 Then
                             ' Direction points from this vertex toward its neighbour, so a
                             ' positive force moves the vertex toward it.
-                            Dim DirctoVtIndexEdge As Vector3d = Element.Direction
-                            DirctoVtIndexEdge.Unitize()
-                            SpringF(index_G).Add(F_Spring * DirctoVtIndexEdge)
+                            Dim Direction As Vector3d = Element.Direction
+                            Direction.Unitize()
+                            SpringF(index_G).Add(F_Spring * Direction)
                         Else
                             SpringF(index_G).Add(New Vector3d(0, 0, 0))
                         End If
@@ -285,12 +285,12 @@ Public Class CoinGraphDrawing
                     ' touch.
                     F_Repulsion = Element.Length - (RadiusOfBranches(index_G) + RadiusOfBranches(V_Target))
                     If F_Repulsion <= 0 Then
-                        Dim DirctoVtIndexEdge As Vector3d = Element.Direction
-                        DirctoVtIndexEdge.Unitize()
+                        Dim Direction As Vector3d = Element.Direction
+                        Direction.Unitize()
                         ' Squaring drops the sign, and the negation points the push away from the
                         ' other vertex. An overlap of 1 with strength 1.4 moves the vertex back by
                         ' 1.4. Exact touching gives a zero push.
-                        RepulsionF(index_G).Add(-(St_Rep * F_Repulsion ^ 2) * DirctoVtIndexEdge)
+                        RepulsionF(index_G).Add(-(St_Rep * F_Repulsion ^ 2) * Direction)
                     Else
                         RepulsionF(index_G).Add(New Vector3d(0, 0, 0))
                     End If
