@@ -75,8 +75,8 @@ Public Class JustifiedGraph
 
     Protected Overrides Sub SolveInstance(DA As Grasshopper.Kernel.IGH_DataAccess)
 
-        Dim DTi As GH_Structure(Of GH_Integer) = Nothing
-        If (Not DA.GetDataTree(4, DTi)) Then Return
+        Dim GraphTree As GH_Structure(Of GH_Integer) = Nothing
+        If (Not DA.GetDataTree(4, GraphTree)) Then Return
         Dim Att As New List(Of Grasshopper.Kernel.Types.GH_ObjectWrapper)
         DA.GetDataList(5, Att)
 
@@ -90,9 +90,9 @@ Public Class JustifiedGraph
         ' Branch order is taken as node order, so the branch at position i must list the
         ' neighbours of node i.
         Dim G As New List(Of List(Of Integer))
-        For Each path As GH_Path In DTi.Paths
+        For Each path As GH_Path In GraphTree.Paths
             Dim i As New List(Of Integer)
-            For Each l As GH_Integer In DTi.Branch(path)
+            For Each l As GH_Integer In GraphTree.Branch(path)
                 i.Add(l.Value)
             Next
             G.Add(i)
@@ -204,11 +204,11 @@ Public Class JustifiedGraph
             Vlocs.AddRange(l1)
         Next
 
-        Dim List1 As New List(Of String)
+        Dim Labels As New List(Of String)
         Dim Bubs As New List(Of Brep)
         Dim Mts As New List(Of DisplayMaterial)
         Dim ActualAreas As New List(Of Double)
-        JAtt(G, DSize, Att, WDp, Ls, List1, Bubs, Mts, ActualAreas)
+        JAtt(G, DSize, Att, WDp, Ls, Labels, Bubs, Mts, ActualAreas)
 
         Dim TSizes As New List(Of Double)
         For n As Integer = 0 To G.Count - 1
@@ -238,7 +238,7 @@ Public Class JustifiedGraph
         Bubbles.AddRange(Bubs)
         Mats.AddRange(Mts)
         Vlocations.AddRange(Vlocs)
-        texts.AddRange(List1)
+        texts.AddRange(Labels)
         TSize.AddRange(TSizes)
         ' Depth labels are one tenth of the level spacing.
         fontsize = DSize / 10
@@ -268,7 +268,7 @@ Public Class JustifiedGraph
 
     Public Sub JAtt(ByVal G As List(Of List(Of Integer)), ByVal DSize As Double, ByVal Att As List(Of GH_ObjectWrapper), ByVal WD As List(Of List(Of Integer)), ByVal L As List(Of List(Of Plane)), ByRef A As List(Of String), ByRef B As List(Of Brep), ByRef C As List(Of DisplayMaterial), ByRef LAreas As List(Of Double))
 
-        If (Not (L.Count = WD.Count) Or (Not L.Count = WD.Count)) Then Return
+        If Not L.Count = WD.Count Then Return
 
         Dim Tex As New List(Of String)
         Dim Ar As New List(Of Double)
