@@ -103,7 +103,7 @@ Public Class GraphFromLinks
             ' Drops links that repeat another within tolerance in either direction.
             links = CleanLinesUD(links)
 
-            Dim aprioriDistances As New Point3dList
+            Dim VertexList As New Point3dList
             DA.SetDataList(1, vertices)
             Dim NeighbourageLists As New List(Of List(Of Integer))
             Dim distancesList As New List(Of List(Of Double))
@@ -111,15 +111,15 @@ Public Class GraphFromLinks
                 NeighbourageLists.Add(New List(Of Integer))
                 distancesList.Add(New List(Of Double))
             Next
-            aprioriDistances.Clear()
-            aprioriDistances.AddRange(vertices)
+            VertexList.Clear()
+            VertexList.AddRange(vertices)
 
-            Dim tt As Double = RhinoDoc.ActiveDoc.ModelAbsoluteTolerance
+            Dim tolerance As Double = RhinoDoc.ActiveDoc.ModelAbsoluteTolerance
             For Each Link As Line In links
                 ' Links whose ends are not both on input points within tolerance are ignored.
-                If EpsilonContains(aprioriDistances, Link.From, tt) And EpsilonContains(aprioriDistances, Link.To, tt) Then
-                    Dim neighbour1 As Integer = aprioriDistances.ClosestIndex(Link.From)
-                    Dim neighbour2 As Integer = aprioriDistances.ClosestIndex(Link.To)
+                If EpsilonContains(VertexList, Link.From, tolerance) And EpsilonContains(VertexList, Link.To, tolerance) Then
+                    Dim neighbour1 As Integer = VertexList.ClosestIndex(Link.From)
+                    Dim neighbour2 As Integer = VertexList.ClosestIndex(Link.To)
                     ' No self-links and no repeated neighbours. Both directions are added, so the
                     ' adjacency stays symmetric.
                     If Not NeighbourageLists(neighbour1).Contains(neighbour2) And neighbour1 <> neighbour2 Then
@@ -157,11 +157,11 @@ Public Class GraphFromLinks
             DA.SetDataTree(0, tree1)
             Dim out As New List(Of Object)
             Dim boundingsphereout As Sphere = Sphere.FitSphereToPoints(vertices)
-            Dim angles As New List(Of Double)
+            Dim HueNumbers As New List(Of Double)
             ' Values are i/(n+1), which stay strictly inside 0..1. For n = 3 they are 0.25, 0.5
             ' and 0.75.
             For i As Integer = 1 To vertices.Count
-                angles.Add(i / (vertices.Count + 1))
+                HueNumbers.Add(i / (vertices.Count + 1))
             Next
             If labels Is Nothing Or Not labels.Count = vertices.Count Then
                 For i As Integer = 0 To vertices.Count - 1
@@ -195,7 +195,7 @@ Public Class GraphFromLinks
 
             Next
             out.Add(normalizedAreas.ToList)
-            out.Add(RainbowColors(angles))
+            out.Add(RainbowColors(HueNumbers))
             DA.SetDataList(2, out)
         End If
     End Sub
@@ -233,15 +233,15 @@ Public Class GraphFromLinks
         Next
     End Function
     Public Function RainbowColors(ByVal x As List(Of Double)) As List(Of Color)
-        Dim GHGRadient As GH_Gradient = GH_Gradient.Spectrum
+        Dim Gradient As GH_Gradient = GH_Gradient.Spectrum
         ' Colours are sampled from the spectrum gradient at each value in 0..1.
-        GHGRadient.Linear = True
-        Dim Angles1(x.Count - 1) As System.Drawing.Color
+        Gradient.Linear = True
+        Dim Colors(x.Count - 1) As System.Drawing.Color
 
         For i As Integer = 0 To x.Count - 1
-            Angles1(i) = GHGRadient.ColourAt(x(i))
+            Colors(i) = Gradient.ColourAt(x(i))
         Next
-        Return Angles1.ToList
+        Return Colors.ToList
 
 
     End Function

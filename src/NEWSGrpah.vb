@@ -181,11 +181,11 @@ Public Class NEWSGrpah
             Next
             TempPoint3dList.Clear()
             TempPoint3dList.AddRange(NewVertices)
-            Dim m As Double = RhinoDoc.ActiveDoc.ModelAbsoluteTolerance
+            Dim tolerance As Double = RhinoDoc.ActiveDoc.ModelAbsoluteTolerance
             For Each item As Line In NewEdges
                 ' A link counts only if both ends lie within the model tolerance of a vertex;
                 ' other links are ignored without a message.
-                If EpsilonContains(TempPoint3dList, item.From, m) And EpsilonContains(TempPoint3dList, item.To, m) Then
+                If EpsilonContains(TempPoint3dList, item.From, tolerance) And EpsilonContains(TempPoint3dList, item.To, tolerance) Then
                     Dim FromIndex As Integer = TempPoint3dList.ClosestIndex(item.From)
                     Dim ToIndex As Integer = TempPoint3dList.ClosestIndex(item.To)
                     ' Self-loops and repeated neighbours are skipped. Each link is recorded at
@@ -268,15 +268,15 @@ Public Class NEWSGrpah
             Next
 
             '---------------------------------------------
-            Dim RandomColors As List(Of Color) = RainbowColors(HueNumbers)
+            Dim Colors As List(Of Color) = RainbowColors(HueNumbers)
             For i As Integer = 0 To 3
                 ' Side nodes are black and appended last, which keeps colours aligned with labels
                 ' and areas by vertex index.
-                RandomColors.Add(Color.Black)
+                Colors.Add(Color.Black)
             Next
             '---------------------------------------------
             OutPutData.Add(AreaPartial)
-            OutPutData.Add(RandomColors)
+            OutPutData.Add(Colors)
             '---------------------------------------------
 
             ' The Attributes output holds three lists in this order: labels, areas and colours,
@@ -366,9 +366,9 @@ Public Class NEWSGrpah
             If E Is Nothing Then
                 Return
             End If
-            Dim NorthLink As Boolean
+            Dim SideLink As Boolean
             For i As Integer = 0 To E.Count - 1
-                NorthLink = False
+                SideLink = False
                 For j As Integer = 0 To R.Count - 1
                     ' Convert the polygons to NURBS curves to use their Contains property
                     Dim NC As NurbsCurve = R(j).ToNurbsCurve
@@ -380,18 +380,18 @@ Public Class NEWSGrpah
                         ' Move the "To" point of the link to the center of that side
                         E(i) = New Line(TempLine.From, R(j).CenterPoint)
                         ' Set the boolean gate to True if things are done
-                        NorthLink = True
+                        SideLink = True
                     ElseIf NC.Contains(E(i).From) = PointContainment.Inside Then
                         ' Link's "From" point is inside a side.
                         ' the link should be orienred from any other side INTO the side.
                         ' To switch things, I should set the "From" point to "To" side
                         E(i) = New Line(TempLine.To, R(j).CenterPoint)
                         ' Set the boolean gate to True if things are done
-                        NorthLink = True
+                        SideLink = True
                     End If
 
                 Next
-                If Not NorthLink Then
+                If Not SideLink Then
                     ' Leave the link as it is if it's not connected to any side
                     E(i) = E(i)
                 End If
