@@ -60,16 +60,16 @@ Public Class DifferenceFactor
         If DA.GetDataList(0, RA) Then
             ' After sorting, index 0 is the minimum and the last index is the maximum.
             RA.Sort()
-            Dim ra1 As Double = RA(RA.Count - 1)
-            Dim ra2 As Double = RA.ToArray.Sum / RA.Count
-            Dim ra3 As Double = RA(0)
+            Dim RAMax As Double = RA(RA.Count - 1)
+            Dim RAMean As Double = RA.ToArray.Sum / RA.Count
+            Dim RAMin As Double = RA(0)
             ' Dividing by this sum turns the three values into proportions that add to 1.
-            Dim shw As Double = (ra1 + ra2 + ra3)
+            Dim shw As Double = (RAMax + RAMean + RAMin)
             ' Natural-log entropy of the three proportions, at most ln 3 when all are equal. A
             ' zero value gives 0 * -Infinity, which is NaN, so the result is NaN.
-            Dim dfe As Double = -((ra1 / (shw) * Math.Log(ra1 / shw, Math.E) + _
-                                   ra2 / (shw) * Math.Log(ra2 / shw, Math.E) + _
-                                   ra3 / (shw) * Math.Log(ra3 / shw, Math.E)))
+            Dim dfe As Double = -((RAMax / (shw) * Math.Log(RAMax / shw, Math.E) + _
+                                   RAMean / (shw) * Math.Log(RAMean / shw, Math.E) + _
+                                   RAMin / (shw) * Math.Log(RAMin / shw, Math.E)))
 
             ' Rescales so that entropy ln 2 gives 0 and ln 3 gives 1. For values 0.2, 0.2, 0.5
             ' (max 0.5, mean 0.3, min 0.2) the entropy is ≈1.030, giving
