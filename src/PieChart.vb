@@ -90,7 +90,7 @@ Public Class PieChart
                 dispmats.Add(New DisplayMaterial(Col))
             Next
 
-            Dim Breps As New List(Of Rhino.Geometry.Surface)
+            Dim Surfaces As New List(Of Rhino.Geometry.Surface)
             Dim actualBreps As New List(Of Brep)
             Dim labelPlanes As New List(Of Plane)
             Dim List_of_Textlocations As New List(Of Point3d)
@@ -102,8 +102,8 @@ Public Class PieChart
             ' The first slice runs from angle 0 to its cumulative area fraction. For areas 1 and 3
             ' the fractions are 0.25 and 1.0, so the slices span 0..π/2 and π/2..2π.
             Dim surf As Surface = RevSurface.Create(boundaryline, revaxis, 0, Cumm(Normalize(Areas))(0) * 2 * Math.PI)
-            Breps.Add(surf)
-            Dim slice As Brep = Brep.CreateFromRevSurface(Breps(0), False, False)
+            Surfaces.Add(surf)
+            Dim slice As Brep = Brep.CreateFromRevSurface(Surfaces(0), False, False)
             slice.Flip()
             actualBreps.Add(slice)
             ' Label anchor: halfway along the radius that bisects the slice.
@@ -122,7 +122,7 @@ Public Class PieChart
             ' edge to edge and the last one ends at 2π.
             For i As Integer = 1 To Areas.Count - 1
 
-                Breps.Add(RevSurface.Create(New Line(pl.Origin, pl.XAxis, r), New Line(pl.Origin, pl.ZAxis, 1), Cumm(Normalize(Areas))(i - 1) * 2 * Math.PI, Cumm(Normalize(Areas))(i) * 2 * Math.PI))
+                Surfaces.Add(RevSurface.Create(New Line(pl.Origin, pl.XAxis, r), New Line(pl.Origin, pl.ZAxis, 1), Cumm(Normalize(Areas))(i - 1) * 2 * Math.PI, Cumm(Normalize(Areas))(i) * 2 * Math.PI))
                 Dim middlelinei As New Line(pl.Origin, c.PointAt((Cumm(Normalize(Areas))(i - 1) * 2 * Math.PI + Cumm(Normalize(Areas))(i) * 2 * Math.PI) / 2))
                 List_of_Textlocations.Add(middlelinei.PointAt(0.5))
                 Dim xdirectioni As Vector3d = middlelinei.PointAt(1) - middlelinei.PointAt(0.5)
@@ -130,7 +130,7 @@ Public Class PieChart
 
                 labelPlanes.Add(New Rhino.Geometry.Plane(List_of_Textlocations(i), xdirectioni, ydirectioni))
 
-                slice = Brep.CreateFromRevSurface(Breps(i), False, False)
+                slice = Brep.CreateFromRevSurface(Surfaces(i), False, False)
                 slice.Flip()
                 actualBreps.Add(slice)
 
