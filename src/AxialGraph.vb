@@ -76,8 +76,8 @@ Public Class AxialGraph
             '//decalre the data tree.
             Dim Tree As New Grasshopper.DataTree(Of Integer)
 
-            '//list of isolated lines.
-            Dim linesOfSingleIntersection As New List(Of List(Of Integer))
+            '//lists of intersecting lines.
+            Dim intersectingLines As New List(Of List(Of Integer))
             ' Collision tolerance is 1% of the document's absolute tolerance, e.g. 0.01 gives
             ' 0.0001.
             Dim tol As Double = 0.01 * RhinoDoc.ActiveDoc.ModelAbsoluteTolerance
@@ -87,7 +87,7 @@ Public Class AxialGraph
             '//calculate the intersections.
             For i = 0 To edges.Count - 1
 
-                linesOfSingleIntersection.Add(New List(Of Integer))
+                intersectingLines.Add(New List(Of Integer))
                 ' Every index gets a branch, so branch i always matches line i and an isolated
                 ' line leaves an empty branch.
                 Tree.EnsurePath(i)
@@ -97,15 +97,15 @@ Public Class AxialGraph
                     '//check the collision of all lines with the ith line and add them to the sub list.
                     If (Curve.PlanarCurveCollision(edges(i).ToNurbsCurve(), edges(j).ToNurbsCurve(), Plane.WorldXY, tol) And i <> j) Then
 
-                        linesOfSingleIntersection(i).Add(j)
+                        intersectingLines(i).Add(j)
 
                     End If
 
                 Next
 
-                If (linesOfSingleIntersection(i).Count > 0) Then
+                If (intersectingLines(i).Count > 0) Then
 
-                    Tree.Branch(i).AddRange(linesOfSingleIntersection(i))
+                    Tree.Branch(i).AddRange(intersectingLines(i))
 
                 Else
 
