@@ -41,32 +41,32 @@ Public Class Branches_Programme
     End Sub
 
     Protected Overrides Sub SolveInstance(DA As IGH_DataAccess)
-        Dim AttributeTree As New List(Of GH_ObjectWrapper)
+        Dim Attributes As New List(Of GH_ObjectWrapper)
         Dim NamesOfSpaces As New List(Of String)
         Dim AreasOfSpaces As New List(Of Double)
         Dim ColorsOfSpaces As New List(Of Color)
         'Feeding parameters into the variables
-        If DA.GetDataList(0, AttributeTree) Then
+        If DA.GetDataList(0, Attributes) Then
             ' Value is an Object, and each assignment converts it at runtime. Items 0, 1 and 2
             ' must wrap lists of strings, doubles and colours, in that order.
-            NamesOfSpaces = AttributeTree.Item(0).Value
-            AreasOfSpaces = AttributeTree.Item(1).Value
-            ColorsOfSpaces = AttributeTree.Item(2).Value
+            NamesOfSpaces = Attributes.Item(0).Value
+            AreasOfSpaces = Attributes.Item(1).Value
+            ColorsOfSpaces = Attributes.Item(2).Value
 
-            Dim AttributeTree2 As New List(Of String)
+            Dim Legends As New List(Of String)
             ' The area count sets the number of legend lines, so the names list needs at least
             ' that many entries.
             For index As Integer = 0 To AreasOfSpaces.Count - 1
                 ' The legend line reads index, name, then the area rounded to the nearest even
                 ' number. An area of 37.4 gives 18.7, rounded to 19, so the line reads "0: Hall,
                 ' 38sqm". Math.Round sends halves to even, so an area of 13 becomes 12.
-                AttributeTree2.Add(String.Format("{2}: {0}, {1}sqm", NamesOfSpaces(index), 2 * Math.Round(AreasOfSpaces(index) / 2), index))
+                Legends.Add(String.Format("{2}: {0}, {1}sqm", NamesOfSpaces(index), 2 * Math.Round(AreasOfSpaces(index) / 2), index))
             Next
             ' Names, areas and colours are passed through unchanged.
             DA.SetDataList(0, NamesOfSpaces)
             DA.SetDataList(1, AreasOfSpaces)
             DA.SetDataList(2, ColorsOfSpaces)
-            DA.SetDataList(3, AttributeTree2)
+            DA.SetDataList(3, Legends)
         End If
 
 
