@@ -123,11 +123,9 @@ Public Class JustifiedGraph
             Return
         End If
         Dim DTexts As New List(Of String)
-        If (Not DList Is Nothing) Then
-            For Each l As Integer In DList
-                DTexts.Add("Depth" & ": " & l)
-            Next
-        End If
+        For Each l As Integer In DList
+            DTexts.Add("Depth" & ": " & l)
+        Next
 
         ' Levels are stored by depth value, so depths must run 0, 1, 2… without gaps.
         Dim RecLs(DList.Count - 1) As Curve
